@@ -11,6 +11,7 @@ Namespace ASP
 <System.Runtime.CompilerServices.CompilerGlobalScope()>
 Public Class emr_spectacleprescription_aspx
     Inherits EMR_SpectaclePrescription
+    Implements System.Web.SessionState.IRequiresSessionState
 
     ''' <summary>
     ''' Shared fields are filled once, by the first instance constructed, and then reused by every
