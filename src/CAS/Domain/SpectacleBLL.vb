@@ -78,6 +78,11 @@ Namespace Cylaza.Mediware.CAS.Domain
                 values("near_left_plus") = Sign(spectacle.sphnvL_value)
                 values("left_near") = Unsigned(spectacle.sphnvL_value)
             End If
+            ' The page doubles each quote of what was typed, as for a literal in SQL text; the
+            ' parameters take the text as typed.
+            For Each column In values.Keys.ToList()
+                If TypeOf values(column) Is String Then values(column) = CStr(values(column)).Replace("''", "'")
+            Next
             Return values
         End Function
 
