@@ -20,7 +20,7 @@ service postgresql start
 as_postgres() { su postgres -c "cd /; $1"; }
 as_postgres "psql -tAc \"SELECT 1 FROM pg_roles WHERE rolname = 'cas'\"" | grep -q 1 || as_postgres "psql -qc \"CREATE ROLE cas LOGIN PASSWORD 'cas'\""
 as_postgres "psql -tAc \"SELECT 1 FROM pg_database WHERE datname = 'cas'\"" | grep -q 1 || as_postgres "createdb -O cas cas"
-PGPASSWORD=cas psql -q -h localhost -U cas -d cas -f db/schema.sql
+PGPASSWORD=cas PGOPTIONS=--client-min-messages=warning psql -q -h localhost -U cas -d cas -f db/schema.sql
 
 nohup fastcgi-mono-server4 /applications=/:"$site"/ /socket=tcp:127.0.0.1:9000 >"$run/fastcgi.log" 2>&1 &
 echo $! >"$run/fastcgi.pid"

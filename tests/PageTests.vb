@@ -46,10 +46,12 @@ Public Class PageTests
     <Fact>
     Public Sub NewOpFormHasEmptyListsAndNoPrintOrStatus()
         Dim page = visitor.GetPage(OpUrl())
-        For Each control In {"ddlsphDVR", "ddlcylDVR", "txtaxisDVR", "ddlSphNVR", "ddlcylNVR", "txtaxisNVR", "ddlsphDVL", "ddlcylL", "txtaxisDVL", "ddlsphNVL", "ddlcylNVL", "txtaxisNVL",
-                                 "txtincreasingfactor", "ddlbifocals", "txtipd", "txttint", "txtadvice", "txtsphDVR", "txtcylL", "hdnChanged", "hidMode", "tblstat", "divPrevData", "btSave"}
-            Assert.Contains("id=""" & control & """", page)
-        Next
+        ' Every control, in the order of the form: each visible value box follows its sign list.
+        Dim positions = {"statdiv", "tblstat", "ddlsphDVR", "txtsphDVR", "ddlcylDVR", "txtcylDVR", "txtaxisDVR", "ddlvisionnDVR", "ddlSphNVR", "txtsphNVR", "ddlcylNVR", "txtcylNVR", "txtaxisNVR", "ddlvisionnNVR",
+                         "ddlsphDVL", "txtsphDVL", "ddlcylL", "txtcylL", "txtaxisDVL", "ddlvisionDVL", "ddlsphNVL", "txtsphNVL", "ddlcylNVL", "txtcylNVL", "txtaxisNVL", "ddlvisionNVL",
+                         "hdnChanged", "hidMode", "txtincreasingfactor", "ddlbifocals", "txtipd", "txttint", "txtadvice", "divPrevData", "btnLoad", "btSave"}.Select(Function(id) page.IndexOf("id=""" & id & """"))
+        Assert.DoesNotContain(-1, positions)
+        Assert.Equal(positions.OrderBy(Function(p) p), positions)
         Assert.Equal(25, Options(page, "ddlvisionnDVR").Length)
         Assert.Equal({"Select", "6/6"}, Options(page, "ddlvisionDVL").Take(2))
         Assert.Equal({"Select", "N6", "N8", "N10", "N12", "N18", "N24", "N36", "&lt;N36", "NI"}, Options(page, "ddlvisionNVL"))
