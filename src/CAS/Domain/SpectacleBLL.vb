@@ -61,22 +61,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                 {"eec_increasefact", Text(spectacle.IncrFactor)}, {"eec_bifocals", Text(spectacle.Bifical)},
                 {"eec_ipd", Text(spectacle.IPD)}, {"eec_tint", Text(spectacle.Tint)}, {"eec_advice", Text(spectacle.Advice)}}
             If type = "Old" Then
-                ' The legacy format has one cylinder per eye for distance and near. The values that the
-                ' page reads without a NULL check are stored as an empty text rather than NULL.
-                values("sphright_plus") = Sign(spectacle.sphdvR_value)
-                values("sp_right_val") = Unsigned(spectacle.sphdvR_value)
-                values("cylright_plus") = Sign(spectacle.cyldvR_value)
-                values("cyl_right_val") = Text(Unsigned(spectacle.cyldvR_value))
-                values("cyl_right_axis") = Text(spectacle.AxisDVR)
-                values("near_right_plus") = Sign(spectacle.sphnvR_value)
-                values("right_near") = Text(Unsigned(spectacle.sphnvR_value))
-                values("sphleft_plus") = Sign(spectacle.sphdvL_value)
-                values("sp_left_val") = Unsigned(spectacle.sphdvL_value)
-                values("cylleft_plus") = Sign(spectacle.cyldvL_value)
-                values("cyl_left_val") = Text(Unsigned(spectacle.cyldvL_value))
-                values("cyl_left_axis") = Text(spectacle.AxisDVL)
-                values("near_left_plus") = Sign(spectacle.sphnvL_value)
-                values("left_near") = Unsigned(spectacle.sphnvL_value)
+                LegacyValues(values, "right", spectacle.sphdvR_value, spectacle.cyldvR_value, spectacle.AxisDVR, spectacle.sphnvR_value)
+                LegacyValues(values, "left", spectacle.sphdvL_value, spectacle.cyldvL_value, spectacle.AxisDVL, spectacle.sphnvL_value)
             End If
             ' The page doubles each quote of what was typed, as for a literal in SQL text; the
             ' parameters take the text as typed.
@@ -85,6 +71,20 @@ Namespace Cylaza.Mediware.CAS.Domain
             Next
             Return values
         End Function
+
+        ''' <summary>
+        ''' The legacy format of one eye: sign and value apart, and one cylinder and axis for distance and
+        ''' near alike. Its values are never NULL, since the page reads some of them without a NULL check.
+        ''' </summary>
+        Private Shared Sub LegacyValues(values As Dictionary(Of String, Object), eye As String, sphere As String, cylinder As String, axis As String, nearSphere As String)
+            values("sph" & eye & "_plus") = Sign(sphere)
+            values("sp_" & eye & "_val") = Unsigned(sphere)
+            values("cyl" & eye & "_plus") = Sign(cylinder)
+            values("cyl_" & eye & "_val") = Unsigned(cylinder)
+            values("cyl_" & eye & "_axis") = If(axis, "")
+            values("near_" & eye & "_plus") = Sign(nearSphere)
+            values(eye & "_near") = Unsigned(nearSphere)
+        End Sub
 
         ''' <summary>The text, or NULL for an empty one.</summary>
         Private Shared Function Text(value As String) As Object
