@@ -3,7 +3,7 @@
 # Mono's FastCGI server behind nginx at http://127.0.0.1:${PORT:-8080}/. Run again to restart.
 set -euo pipefail
 cd "$(dirname "$0")"
-top=$(pwd) site=$(pwd)/site run=$(pwd)/run port=${PORT:-8080}
+site=$(pwd)/site run=$(pwd)/run port=${PORT:-8080}
 
 mkdir -p "$run"
 for pid in "$run"/*.pid; do [ -f "$pid" ] && { kill "$(cat "$pid")" 2>/dev/null || true; }; rm -f "$pid"; done

@@ -6,15 +6,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The visit's OP consultation; OpnKey 0 when the visit has none yet.</summary>
         Public Function GetOpConsultation(visitNo As String, ptNo As String, doCode As String, status As String) As OpConsultDto
-            Dim rows = Query("SELECT opn_key, visit_date, us_code FROM op_consult WHERE vsc_slno = @visitNo AND pt_no = @ptNo AND do_code = @doCode",
-                             New Dictionary(Of String, Object) From {{"visitNo", visitNo}, {"ptNo", ptNo}, {"doCode", doCode}}).Rows
-            Dim consult As New OpConsultDto With {.VisitSlNo = visitNo, .PatientNo = ptNo, .DoctorCode = doCode}
-            If rows.Count > 0 Then
-                consult.OpnKey = rows(0)("opn_key")
-                consult.VisitDate = rows(0)("visit_date")
-                consult.UserCode = rows(0)("us_code").ToString()
-            End If
-            Return consult
+            Dim opnKey = Execute("SELECT opn_key FROM op_consult WHERE vsc_slno = @visitNo AND pt_no = @ptNo AND do_code = @doCode",
+                                 New Dictionary(Of String, Object) From {{"visitNo", visitNo}, {"ptNo", ptNo}, {"doCode", doCode}})
+            Return New OpConsultDto With {.OpnKey = If(opnKey, 0), .VisitSlNo = visitNo, .PatientNo = ptNo, .DoctorCode = doCode}
         End Function
 
         Public Function Save(consult As OpConsultDto) As Boolean
@@ -28,11 +22,9 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>The admission's IP consultation; OpnKey 0 when none matches.</summary>
         Public Function GetIPConsultation(ipNo As String, ptNo As String, doCode As String, admitDate As DateTime, cvSlno As String, trSlno As String, consultDate As DateTime) As IPConsultDto
-            Dim rows = Query("SELECT opn_key FROM ip_consult WHERE ip_no = @ipNo AND pt_no = @ptNo AND do_code = @doCode AND admit_date = @admitDate AND cv_slno = @cvSlno AND tr_slno = @trSlno",
-                             New Dictionary(Of String, Object) From {{"ipNo", ipNo}, {"ptNo", ptNo}, {"doCode", doCode}, {"admitDate", admitDate.Date}, {"cvSlno", cvSlno}, {"trSlno", trSlno}}).Rows
-            Dim consult As New IPConsultDto With {.VisitSlNo = ipNo, .PatientNo = ptNo, .DoctorCode = doCode, .VisitDate = admitDate, .CVSlno = cvSlno, .TRSlno = trSlno}
-            If rows.Count > 0 Then consult.OpnKey = rows(0)("opn_key")
-            Return consult
+            Dim opnKey = Execute("SELECT opn_key FROM ip_consult WHERE ip_no = @ipNo AND pt_no = @ptNo AND do_code = @doCode AND admit_date = @admitDate AND cv_slno = @cvSlno AND tr_slno = @trSlno",
+                                 New Dictionary(Of String, Object) From {{"ipNo", ipNo}, {"ptNo", ptNo}, {"doCode", doCode}, {"admitDate", admitDate.Date}, {"cvSlno", cvSlno}, {"trSlno", trSlno}})
+            Return New IPConsultDto With {.OpnKey = If(opnKey, 0), .VisitSlNo = ipNo, .PatientNo = ptNo, .DoctorCode = doCode, .VisitDate = admitDate, .CVSlno = cvSlno, .TRSlno = trSlno}
         End Function
     End Class
 End Namespace
