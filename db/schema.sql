@@ -24,7 +24,8 @@ CREATE TABLE IF NOT EXISTS ip_consult (
     tr_slno    varchar(20)
 );
 
--- One eye record a visit or admission. eec_status: N new; P, B and D are set by billing.
+-- One eye record a visit or admission. eec_status: N new; P, B and D are set by billing, which
+-- may also leave it empty.
 -- The eec_acc columns hold the refraction accepted elsewhere; the upper-case ones are the legacy
 -- (Old) format.
 CREATE TABLE IF NOT EXISTS eye_record (
@@ -38,7 +39,7 @@ CREATE TABLE IF NOT EXISTS eye_record (
     eec_date         timestamp NOT NULL DEFAULT now(),
     us_code          varchar(20),
     ho_code          varchar(20),
-    eec_status       varchar(1) NOT NULL DEFAULT 'N',
+    eec_status       varchar(1) DEFAULT 'N',
     eec_dvrsph       varchar(10),
     eec_dvrcyl       varchar(10),
     een_dvraxis      varchar(3),

@@ -186,7 +186,7 @@ Partial Class EMR_SpectaclePrescription
                     txttint.Value = dt.Rows(0)("eec_Tint")
                 End If
 
-                If dt.Rows(0)("eec_status") = "N" Then
+                If dt.Rows(0)("eec_status").ToString.Trim = "N" Then
 
                     If hdntxtsphDVR.Value = "" Then
                         If Not IsDBNull(dt.Rows(0)("eec_accodsph")) Then
@@ -642,7 +642,8 @@ Partial Class EMR_SpectaclePrescription
                     Return True
                 End If
             End If
-            Return True
+            RunScript("ShowError('Error','Failed to Save Spectacle Prescription.');")
+            Return False
         Catch ex As Exception
             Dim msg As String
             msg = "Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " " & "Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl
@@ -711,7 +712,9 @@ Partial Class EMR_SpectaclePrescription
                 divPrevData.InnerHtml = "Data Not Found"
             End If
         Catch ex As Exception
-
+            Dim msg As String
+            msg = "Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " " & "Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl
+            objgen.AddToLogFile(msg, ex, "", "")
         End Try
     End Sub
 

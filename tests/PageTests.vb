@@ -154,6 +154,8 @@ Public Class PageTests
         Assert.Contains("ShowSuccess();NextPage();", Save(OpUrl(type:="Old"), changes))
         Assert.Equal({"-", "1.75", "+", "0.25", "45", "+", "1.00", DBNull.Value, "0.50", ""},
                      Record("sphright_plus, sp_right_val, cylright_plus, cyl_right_val, cyl_right_axis, near_right_plus, right_near, sphleft_plus, sp_left_val, left_near").Rows(0).ItemArray)
+        ' A record with no status still loads to the end.
+        Query("UPDATE eye_record SET eec_status = NULL WHERE pt_no = @p0", patient)
         Dim form = Visitor.Form(visitor.GetPage(OpUrl(type:="Old")))
         For Each field In changes
             Assert.Equal(field.Value, form(field.Key))
