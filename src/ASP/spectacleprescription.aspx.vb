@@ -39,10 +39,7 @@ Public Class emr_spectacleprescription_aspx
         Me.AppRelativeVirtualPath = "~/EMR/SpectaclePrescription.aspx"
         If Not initialized Then
             stringResource = Me.ReadStringResource()
-            Dim dependencies(1) As String
-            dependencies(0) = "~/EMR/SpectaclePrescription.aspx"
-            dependencies(1) = "~/EMR/SpectaclePrescription.aspx.vb"
-            fileDependencies = Me.GetWrappedFileDependencies(dependencies)
+            fileDependencies = Me.GetWrappedFileDependencies({"~/EMR/SpectaclePrescription.aspx", "~/EMR/SpectaclePrescription.aspx.vb"})
             initialized = True
         End If
         ' ScriptTimeout is in seconds, so 30000000 is about 347 days. It is set again on every
@@ -166,12 +163,11 @@ Public Class emr_spectacleprescription_aspx
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function BuildStatusTable() As HtmlTable
-        Dim table As New HtmlTable()
         ' Assigning to the page field lets the base class code reach this control.
-        tblstat = table
-        table.ID = "tblstat"
-        SetControlAttribute(table, "class", "HundredPerW stat")
-        SetControlAttribute(table, "style", "border: thin solid #0066FF;" & vbCrLf & "                            width: 30%; float: right;")
+        tblstat = New HtmlTable()
+        tblstat.ID = "tblstat"
+        SetControlAttribute(tblstat, "class", "HundredPerW stat")
+        SetControlAttribute(tblstat, "style", "border: thin solid #0066FF;" & vbCrLf & "                            width: 30%; float: right;")
 
         Dim row As New HtmlTableRow()
 
@@ -184,19 +180,18 @@ Public Class emr_spectacleprescription_aspx
         Dim statusCell As New HtmlTableCell("td")
         Dim statusParser As IParserAccessor = statusCell
         statusParser.AddParsedSubObject(New LiteralControl(vbCrLf & "                                    "))
-        Dim statusLabel As New Label()
-        lblstatus = statusLabel
+        lblstatus = New Label()
         ' The skin is applied before any other property is set, so the explicit settings below
         ' override the theme's values.
-        statusLabel.ApplyStyleSheetSkin(Me)
-        statusLabel.ID = "lblstatus"
-        statusLabel.ForeColor = System.Drawing.Color.Red
-        statusParser.AddParsedSubObject(statusLabel)
+        lblstatus.ApplyStyleSheetSkin(Me)
+        lblstatus.ID = "lblstatus"
+        lblstatus.ForeColor = System.Drawing.Color.Red
+        statusParser.AddParsedSubObject(lblstatus)
         statusParser.AddParsedSubObject(New LiteralControl(vbCrLf & "                                "))
         row.Cells.Add(statusCell)
 
-        table.Rows.Add(row)
-        Return table
+        tblstat.Rows.Add(row)
+        Return tblstat
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
@@ -363,12 +358,11 @@ Public Class emr_spectacleprescription_aspx
 
     <System.Diagnostics.DebuggerNonUserCode()>
     Private Function BuildForm() As HtmlForm
-        Dim form As New HtmlForm()
         ' Like the other field assignments here, this exposes the control to the base class under
         ' its ID.
-        spectacleprescription = form
-        form.ID = "spectacleprescription"
-        Dim parser As IParserAccessor = form
+        spectacleprescription = New HtmlForm()
+        spectacleprescription.ID = "spectacleprescription"
+        Dim parser As IParserAccessor = spectacleprescription
 
         parser.AddParsedSubObject(New LiteralControl(vbCrLf & "    "))
         hdnkeyvalue = BuildHiddenField("hdnkeyvalue")
@@ -409,10 +403,9 @@ Public Class emr_spectacleprescription_aspx
         parser.AddParsedSubObject(New LiteralControl(vbCrLf & "    <div>" & vbCrLf & "        <div id=""SummaryDiv"" style=""margin-top: 36px; width: 100%; height: 100%; box-sizing: border-box;"">" & vbCrLf & "            "))
 
         ' ScriptManager has to sit inside the server form, and a page can have only one.
-        Dim scriptManager As New ScriptManager()
-        ScriptManager1 = scriptManager
-        scriptManager.ID = "ScriptManager1"
-        parser.AddParsedSubObject(scriptManager)
+        ScriptManager1 = New ScriptManager()
+        ScriptManager1.ID = "ScriptManager1"
+        parser.AddParsedSubObject(ScriptManager1)
         ' The form's resource blocks continue the head's sequence, each starting where the last
         ' ended: 14434+322=14756, 14756+2752=17508, and so on up to 27590+323=27913. A new control
         ' must go between two blocks. Putting one inside a block would need the block split at the
@@ -512,7 +505,7 @@ Public Class emr_spectacleprescription_aspx
         btSave = BuildSaveButton()
         parser.AddParsedSubObject(btSave)
         parser.AddParsedSubObject(New LiteralControl(vbCrLf & "    </div>" & vbCrLf & "    "))
-        Return form
+        Return spectacleprescription
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()>
