@@ -656,7 +656,7 @@ Partial Class EMR_SpectaclePrescription
     End Function
 
     Private Sub RunScript(ByVal Script As String)
-        ScriptManager.RegisterClientScriptBlock(Me, Me.[GetType](), DateTime.Now.ToString("yyyyMMddHHmmss") & Rnd(1500).ToString(), Script, True)
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss") & Rnd(1500).ToString(), Script, True)
     End Sub
 
     Sub FillAddVision()
